@@ -36,6 +36,21 @@ Public Class ConversionTests
         Return latin1.GetString(File.ReadAllBytes(Path.Combine(dst, name)))
     End Function
 
+    ''' <summary>
+    ''' The index holds the title and one "P" line a file, numbered from 1, and each numbered
+    ''' output file holds its file's bytes.
+    ''' </summary>
+    Private Sub AssertIndexAndFiles(ByVal index As String, ByVal title As String, ByVal files As IEnumerable(Of (String, Byte, Byte())))
+        Dim expected = Padded(title, " "c)
+        Dim number = 0
+        For Each f In files
+            number += 1
+            expected &= IndexLine("P"c, number, f.Item1, " "c)
+            Assert.Equal(f.Item3, File.ReadAllBytes(Path.Combine(dst, CStr(number))))
+        Next
+        Assert.Equal(expected, ReadText(index))
+    End Sub
+
     <Fact>
     Public Sub SeveralImagesGoIntoOneIndexWithNumberedFiles()
         Dim a = {("A-ONE", CByte(&H82), Content(600, 1)), ("A-TWO", CByte(&H81), Content(70, 2))}
@@ -45,15 +60,9 @@ Public Class ConversionTests
 
         Program.Main({"-s", src, "-d", dst, "-f", "games", "-t", "MY GAMES"})
 
-        Dim index = ReadText("games.m2i")
         ' The images are read in directory order, so the first line tells which came first.
-        Dim files = If(index.Substring(33, 5) = "A-ONE", a.Concat(b), b.Concat(a)).ToArray()
-        Dim expected = Padded("MY GAMES", " "c)
-        For i = 0 To files.Length - 1
-            expected &= IndexLine("P"c, i + 1, files(i).Item1, " "c)
-            Assert.Equal(files(i).Item3, File.ReadAllBytes(Path.Combine(dst, CStr(i + 1))))
-        Next
-        Assert.Equal(expected, index)
+        Dim aFirst = ReadText("games.m2i").Substring(33, 5) = "A-ONE"
+        AssertIndexAndFiles("games.m2i", "MY GAMES", If(aFirst, a.Concat(b), b.Concat(a)))
         Assert.False(File.Exists(Path.Combine(dst, "doppelt.txt")))
     End Sub
 
@@ -150,14 +159,7 @@ Public Class ConversionTests
 
         Program.Main({"-s", src, "-d", dst, "-f", "long", "-t", "LONG"})
 
-        Dim expected = Padded("LONG", " "c)
-        Dim number = 0
-        For Each f In files.Where(Function(x) x.Item2 <> 0)
-            number += 1
-            expected &= IndexLine("P"c, number, f.Item1, " "c)
-            Assert.Equal(f.Item3, File.ReadAllBytes(Path.Combine(dst, CStr(number))))
-        Next
-        Assert.Equal(expected, ReadText("long.m2i"))
+        AssertIndexAndFiles("long.m2i", "LONG", files.Where(Function(x) x.Item2 <> 0))
     End Sub
 
 End Class
