@@ -172,8 +172,11 @@ Imports System.IO
             Dim s As Stream
             Dim ser As New XmlSerializer(GetType(PathSettings))
             s = File.Open(fileName, FileMode.Open, FileAccess.Read)
-            LoadSettings = CType(ser.Deserialize(s), PathSettings)
-            s.Close()
+            Try
+                LoadSettings = CType(ser.Deserialize(s), PathSettings)
+            Finally
+                s.Close()
+            End Try
         End Function
         Sub oneDir(ByVal pFileNameD64 As String, ByVal pFileNameM2i As String, ByVal pM2iFileName As String, ByVal pM2iTitel As String, ByVal pFileAttrHidden As Boolean, ByVal pOneM2iperD64 As Boolean, ByVal pS2i As Boolean)
             Dim d64FileName As String
