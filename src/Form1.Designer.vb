@@ -32,8 +32,8 @@ Partial Public Class Form1
         Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(Form1))
         Me.Button1 = New System.Windows.Forms.Button
         Me.StatusBar1 = New System.Windows.Forms.StatusBar
-        Me.FileNameD64 = New System.Windows.Forms.TextBox
-        Me.FileNameM2I = New System.Windows.Forms.TextBox
+        Me.d64Pfad = New System.Windows.Forms.TextBox
+        Me.m2iPfad = New System.Windows.Forms.TextBox
         Me.Label1 = New System.Windows.Forms.Label
         Me.Label2 = New System.Windows.Forms.Label
         Me.Button2 = New System.Windows.Forms.Button
@@ -64,19 +64,19 @@ Partial Public Class Form1
         Me.StatusBar1.Size = New System.Drawing.Size(352, 22)
         Me.StatusBar1.TabIndex = 1
         '
-        'FileNameD64
+        'd64Pfad
         '
-        Me.FileNameD64.Location = New System.Drawing.Point(32, 40)
-        Me.FileNameD64.Name = "FileNameD64"
-        Me.FileNameD64.Size = New System.Drawing.Size(264, 20)
-        Me.FileNameD64.TabIndex = 2
+        Me.d64Pfad.Location = New System.Drawing.Point(32, 40)
+        Me.d64Pfad.Name = "d64Pfad"
+        Me.d64Pfad.Size = New System.Drawing.Size(264, 20)
+        Me.d64Pfad.TabIndex = 2
         '
-        'FileNameM2I
+        'm2iPfad
         '
-        Me.FileNameM2I.Location = New System.Drawing.Point(32, 80)
-        Me.FileNameM2I.Name = "FileNameM2I"
-        Me.FileNameM2I.Size = New System.Drawing.Size(264, 20)
-        Me.FileNameM2I.TabIndex = 6
+        Me.m2iPfad.Location = New System.Drawing.Point(32, 80)
+        Me.m2iPfad.Name = "m2iPfad"
+        Me.m2iPfad.Size = New System.Drawing.Size(264, 20)
+        Me.m2iPfad.TabIndex = 6
         '
         'Label1
         '
@@ -186,8 +186,8 @@ Partial Public Class Form1
         Me.Controls.Add(Me.Button2)
         Me.Controls.Add(Me.Label2)
         Me.Controls.Add(Me.Label1)
-        Me.Controls.Add(Me.FileNameM2I)
-        Me.Controls.Add(Me.FileNameD64)
+        Me.Controls.Add(Me.m2iPfad)
+        Me.Controls.Add(Me.d64Pfad)
         Me.Controls.Add(Me.StatusBar1)
         Me.Controls.Add(Me.Button1)
         Me.Icon = CType(resources.GetObject("$this.Icon"), System.Drawing.Icon)
@@ -206,8 +206,8 @@ Partial Public Class Form1
     Friend WithEvents Label1 As System.Windows.Forms.Label
     Friend WithEvents Label2 As System.Windows.Forms.Label
     Friend WithEvents Button2 As System.Windows.Forms.Button
-    Friend WithEvents FileNameD64 As System.Windows.Forms.TextBox
-    Friend WithEvents FileNameM2I As System.Windows.Forms.TextBox
+    Friend WithEvents d64Pfad As System.Windows.Forms.TextBox
+    Friend WithEvents m2iPfad As System.Windows.Forms.TextBox
     Friend WithEvents Button3 As System.Windows.Forms.Button
     Friend WithEvents Label3 As System.Windows.Forms.Label
     Friend WithEvents Label4 As System.Windows.Forms.Label

@@ -9,8 +9,8 @@ Partial Public Class Form1
         If (IO.File.Exists(Application.StartupPath & "\" & iniFile)) Then
             sett = LoadSettings(Application.StartupPath & "\" & iniFile)
 
-            FileNameD64.Text = sett.d64Pfad
-            FileNameM2I.Text = sett.m2iPfad
+            d64Pfad.Text = sett.d64Pfad
+            m2iPfad.Text = sett.m2iPfad
             m2iFilename.Text = sett.m2iDateiname
             m2iTitel.Text = sett.m2iTitel
             oneM2iperD64.Checked = sett.oneM2iperD64
@@ -23,12 +23,12 @@ Partial Public Class Form1
     End Sub
 
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
-        oneDir(FileNameD64.Text, FileNameM2I.Text, m2iFilename.Text, m2iTitel.Text, fileAttrHidden.Checked, oneM2iperD64.Checked, Me.s2i.Checked)
+        oneDir(d64Pfad.Text, m2iPfad.Text, m2iFilename.Text, m2iTitel.Text, fileAttrHidden.Checked, oneM2iperD64.Checked, Me.s2i.Checked)
     End Sub
 
     Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button2.Click
         If folderDlg1.ShowDialog = DialogResult.OK Then
-            FileNameD64.Text = folderDlg1.SelectedPath
+            d64Pfad.Text = folderDlg1.SelectedPath
         End If
     End Sub
 
@@ -37,7 +37,7 @@ Partial Public Class Form1
         ' The dialog is shared with Button2, so it opens at the last folder picked by either
         ' button.
         If folderDlg1.ShowDialog = DialogResult.OK Then
-            FileNameM2I.Text = folderDlg1.SelectedPath
+            m2iPfad.Text = folderDlg1.SelectedPath
         End If
     End Sub
 

@@ -178,7 +178,7 @@ Imports System.IO
                 s.Close()
             End Try
         End Function
-        Sub oneDir(ByVal pFileNameD64 As String, ByVal pFileNameM2i As String, ByVal pM2iFileName As String, ByVal pM2iTitel As String, ByVal pFileAttrHidden As Boolean, ByVal pOneM2iperD64 As Boolean, ByVal pS2i As Boolean)
+        Sub oneDir(ByVal pD64Pfad As String, ByVal pM2iPfad As String, ByVal pM2iFileName As String, ByVal pM2iTitel As String, ByVal pFileAttrHidden As Boolean, ByVal pOneM2iperD64 As Boolean, ByVal pS2i As Boolean)
             Dim d64FileName As String
             Dim d64Count As Integer
             Dim msgStr1 As String = ""
@@ -192,11 +192,11 @@ Imports System.IO
                 hDoppelt = 0
                 writeStatusBar("", "")
 
-                If pFileNameD64 = "" Then
+                If pD64Pfad = "" Then
                     writeStatusBar("F", "Pfad für d64 Dateien auswählen")
                     Exit Sub
                 End If
-                If pFileNameM2i = "" Then
+                If pM2iPfad = "" Then
                     writeStatusBar("F", "Pfad für m2i Dateien auswählen")
                     Exit Sub
                 End If
@@ -208,18 +208,18 @@ Imports System.IO
                     writeStatusBar("F", "Titel für m2i-File eingeben")
                     Exit Sub
                 End If
-                If Not Directory.Exists(pFileNameD64) Then
+                If Not Directory.Exists(pD64Pfad) Then
                     writeStatusBar("F", "Verzeichnis für d64 Dateien existiert nicht")
                     Exit Sub
                 End If
-                If Not Directory.Exists(pFileNameM2i) Then
+                If Not Directory.Exists(pM2iPfad) Then
                     writeStatusBar("F", "Verzeichnis für m2i Dateien existiert nicht")
                     Exit Sub
                 End If
 
                 ReDim hFiles(0)
-                sett.d64Pfad = pFileNameD64
-                sett.m2iPfad = pFileNameM2i
+                sett.d64Pfad = pD64Pfad
+                sett.m2iPfad = pM2iPfad
                 sett.m2iDateiname = pM2iFileName
                 sett.m2iTitel = pM2iTitel
                 sett.fileAttrHidden = pFileAttrHidden
@@ -235,18 +235,18 @@ Imports System.IO
                 ' ".m2i" is appended unless the name already ends in it, compared
                 ' case-insensitively.
                 If UCase(Microsoft.VisualBasic.Right(pM2iFileName, 4)) <> ".M2I" Then
-                    hFile = pFileNameM2i & "\" & pM2iFileName & ".m2i"
+                    hFile = pM2iPfad & "\" & pM2iFileName & ".m2i"
                 Else
-                    hFile = pFileNameM2i & "\" & pM2iFileName
+                    hFile = pM2iPfad & "\" & pM2iFileName
                 End If
 
                 ' Removes a stale duplicate list, so one left by an earlier run is not taken
                 ' for this run's result.
-                If IO.File.Exists(pFileNameM2i & "\doppelt.txt") Then
-                    Kill(pFileNameM2i & "\doppelt.txt")
+                If IO.File.Exists(pM2iPfad & "\doppelt.txt") Then
+                    Kill(pM2iPfad & "\doppelt.txt")
                 End If
 
-                d64FileName = Dir(pFileNameD64 & "\*.d64")
+                d64FileName = Dir(pD64Pfad & "\*.d64")
                 Do While d64FileName <> ""
                     writeStatusBar("M", "Datei=" & d64FileName)
                     d64Count = d64Count + 1
@@ -275,7 +275,7 @@ Imports System.IO
                         End If
                     Else
                         ' 1 m2i-Datei = 1 d64-Datei
-                        hFile = pFileNameM2i & "\" & Replace(LCase(d64FileName), ".d64", ".m2i")
+                        hFile = pM2iPfad & "\" & Replace(LCase(d64FileName), ".d64", ".m2i")
                         ' The header title is the image name, uppercased, without ".D64", and
                         ' cut to 16 characters.
                         hFileD = Replace(UCase(d64FileName), ".D64", "")
@@ -300,7 +300,7 @@ Imports System.IO
                         swM2I.Write(CByte(&HA))
 
                     End If
-                    LoadD64(pFileNameD64 & "\" & d64FileName, pFileNameM2i, pFileAttrHidden, pOneM2iperD64, pS2i)
+                    LoadD64(pD64Pfad & "\" & d64FileName, pM2iPfad, pFileAttrHidden, pOneM2iperD64, pS2i)
                     ' A failed image stops the run. Files already written stay on disk, and
                     ' the Try blocks at the end close any open streams.
                     If hErr Then Exit Do

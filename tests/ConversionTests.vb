@@ -123,8 +123,8 @@ Public Class ConversionTests
             Program.d64Form.Button1.PerformClick()
             Assert.Equal("Pfad für d64 Dateien auswählen", Program.d64Form.StatusBar1.Text)
 
-            Program.d64Form.FileNameD64.Text = src
-            Program.d64Form.FileNameM2I.Text = dst
+            Program.d64Form.d64Pfad.Text = src
+            Program.d64Form.m2iPfad.Text = dst
             Program.d64Form.m2iFilename.Text = "window"
             Program.d64Form.m2iTitel.Text = "WINDOW"
             Program.d64Form.s2i.Checked = True
@@ -134,7 +134,7 @@ Public Class ConversionTests
 
             Using again As New Form1
                 again.Show()
-                Assert.Equal({src, dst, "window", "WINDOW"}, {again.FileNameD64.Text, again.FileNameM2I.Text, again.m2iFilename.Text, again.m2iTitel.Text})
+                Assert.Equal({src, dst, "window", "WINDOW"}, {again.d64Pfad.Text, again.m2iPfad.Text, again.m2iFilename.Text, again.m2iTitel.Text})
                 Assert.Equal({False, False, True}, {again.fileAttrHidden.Checked, again.oneM2iperD64.Checked, again.s2i.Checked})
             End Using
         Finally
