@@ -390,7 +390,7 @@ Imports System.IO
         Private Sub LoadD64(ByVal fileName As String, ByVal outDir As String, ByVal pHidden As Boolean, ByVal pOneM2iperD64 As Boolean, ByVal pS2i As Boolean)
             Dim data() As Byte = New Byte() {0}
             Dim adr As Integer
-            Dim dirSekt As Integer
+            Dim dirEntry As Integer
             Dim i As Integer
             Dim artChar As String
             Dim artType As Integer
@@ -427,16 +427,16 @@ Imports System.IO
                 Do
                     adr = hSekt
                     MarkSektor(dirUsed, adr, fileName)
-                    dirSekt = 0
+                    dirEntry = 0
                     ' A directory sector holds 8 entries of 32 bytes. The test 2 + 32*d < 255
                     ' allows d = 0 to 7. Within an entry, byte 2 is the type, bytes 3-4 are
                     ' the first track and sector, and bytes 5-20 are the 16-byte name.
-                    Do While (adr + 2 + (dirSekt * &H20)) < (adr + &HFF)
+                    Do While (adr + 2 + (dirEntry * &H20)) < (adr + &HFF)
                         ' A type byte of 0 means an empty slot, which is skipped and gets no
                         ' number.
-                        If data(adr + 2 + (dirSekt * &H20)) > 0 Then
+                        If data(adr + 2 + (dirEntry * &H20)) > 0 Then
 
-                            artType = data(adr + 2 + (dirSekt * &H20)) And 7
+                            artType = data(adr + 2 + (dirEntry * &H20)) And 7
                             ' Without S2i every entry is listed as "P", whatever its type byte
                             ' holds.
                             If Not pS2i Then
@@ -462,7 +462,7 @@ Imports System.IO
                                 ' 0xA0 is the name padding on disk. It is kept for S2i and
                                 ' turned into a space otherwise, so the index and the
                                 ' duplicate check use the same form.
-                                If data(adr + (dirSekt * &H20) + 5 + namLoop) = &HA0 Then
+                                If data(adr + (dirEntry * &H20) + 5 + namLoop) = &HA0 Then
                                     If pS2i Then
                                         namArr(namLoop) = &HA0
                                         C64Name = C64Name & Chr(&HA0)
@@ -471,8 +471,8 @@ Imports System.IO
                                         C64Name = C64Name & " "
                                     End If
                                 Else
-                                    namArr(namLoop) = data(adr + (dirSekt * &H20) + 5 + namLoop)
-                                    C64Name = C64Name & Chr(data(adr + (dirSekt * &H20) + 5 + namLoop))
+                                    namArr(namLoop) = data(adr + (dirEntry * &H20) + 5 + namLoop)
+                                    C64Name = C64Name & Chr(data(adr + (dirEntry * &H20) + 5 + namLoop))
 
                                 End If
                                 namLoop = namLoop + 1
@@ -490,8 +490,8 @@ Imports System.IO
                             End If
                             fileSP = New FileStream(outDir & "\" & fileCount, FileMode.Create, FileAccess.Write)
                             swFileSP = New BinaryWriter(fileSP)
-                            Track = data(adr + (dirSekt * &H20) + 3)
-                            Sektor = data(adr + (dirSekt * &H20) + 4)
+                            Track = data(adr + (dirEntry * &H20) + 3)
+                            Sektor = data(adr + (dirEntry * &H20) + 4)
                             ' A fresh map is made for each file, so two files sharing a sector
                             ' are not reported. Only a cycle within one file's chain, or a
                             ' link outside the image, is caught.
@@ -568,7 +568,7 @@ Imports System.IO
                             swM2I.Write(CByte(&HA))
 
                         End If
-                        dirSekt = dirSekt + 1
+                        dirEntry = dirEntry + 1
                     Loop
                     ' Bytes 0-1 of a directory sector link to the next one. Track 0 ends the
                     ' directory.
