@@ -401,7 +401,7 @@ Imports System.IO
             Dim C64Name As String
             Dim Track As Integer
             Dim Sektor As Integer
-            Dim hSektEnd As Integer
+            Dim hSektAdr As Integer
             Dim hSekt As Integer
             Dim hCount As Integer
             Dim swFileSP As IO.BinaryWriter = Nothing
@@ -502,17 +502,17 @@ Imports System.IO
                                 ' byte is then the index of the last used byte. Example: a
                                 ' final link of 0,65 writes bytes 2 to 65, which is 64 bytes.
                                 ' Any other sector writes bytes 2 to 255, which is 254 bytes.
-                                hSektEnd = TrackSekt(Track) + &H100 * Sektor
-                                MarkSektor(sektUsed, hSektEnd, fileName)
-                                Track = data(hSektEnd)
-                                Sektor = data(hSektEnd + 1)
+                                hSektAdr = TrackSekt(Track) + &H100 * Sektor
+                                MarkSektor(sektUsed, hSektAdr, fileName)
+                                Track = data(hSektAdr)
+                                Sektor = data(hSektAdr + 1)
                                 If Track = 0 Then
-                                    hCount = data(hSektEnd + 1)
+                                    hCount = data(hSektAdr + 1)
                                 Else
                                     hCount = 255
                                 End If
                                 For i = 2 To hCount
-                                    swFileSP.Write(data(hSektEnd + i))
+                                    swFileSP.Write(data(hSektAdr + i))
                                 Next
                             Loop Until Track <= 0
                             swFileSP.Close()
