@@ -24,7 +24,7 @@ Imports System.IO
             Dim pHidden As Boolean
             Dim pOneM2iperD64 As Boolean
             Dim pS2i As Boolean
-            Dim CmdParam As Boolean
+            Dim CmdParamErr As Boolean
             Dim c As Integer
             Dim CmdParam_Anf As String
 
@@ -37,7 +37,7 @@ Imports System.IO
             Else
                 flagBatch = True
                 loadDefaults()
-                CmdParam = False
+                CmdParamErr = False
                 CmdParam_Anf = ""
                 pHidden = False
                 pOneM2iperD64 = False
@@ -65,14 +65,14 @@ Imports System.IO
                                 CmdParam_Anf = "-s2i" Then
                             'Parameter ok
                         Else
-                            CmdParam = True
+                            CmdParamErr = True
                             Exit For
                         End If
                     Else
                         ' An argument without a dash that is not the value of -s, -d, -f or -t
                         ' is rejected, and the usage text is shown.
                         If CmdParam_Anf = "" Then
-                            CmdParam = True
+                            CmdParamErr = True
                             Exit For
                         End If
                         CmdParam_Anf = ""
@@ -91,7 +91,7 @@ Imports System.IO
                         CmdParam_Anf = ""
                     End If
                 Next
-                If CmdParam Then
+                If CmdParamErr Then
                     MsgBox("Parameter:" & Chr(13) & _
                      "   " & "-s <Pfad>....Sourcedir mit d64 Dateien" & Chr(13) & _
                      "   " & "-d <Pfad>....Destination" & Chr(13) & _
