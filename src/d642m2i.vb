@@ -388,7 +388,7 @@ Imports System.IO
 
 
         Private Sub LoadD64(ByVal fileName As String, ByVal outDir As String, ByVal pHidden As Boolean, ByVal pOneM2iperD64 As Boolean, ByVal pS2i As Boolean)
-            Dim data() As Byte = New Byte() {0}
+            Dim data() As Byte
             Dim adr As Integer
             Dim dirEntry As Integer
             Dim i As Integer
@@ -413,7 +413,6 @@ Imports System.IO
             Try
                 fsD64 = New FileStream(fileName, FileMode.Open, FileAccess.Read)
                 brD64 = New BinaryReader(fsD64)
-                ReDim data(CInt(fsD64.Length))
                 data = brD64.ReadBytes(CInt(fsD64.Length))
                 brD64.Close()
                 fsD64.Close()
